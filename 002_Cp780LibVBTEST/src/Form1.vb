@@ -1,4 +1,4 @@
-Imports Cp780LibVB
+Imports CalibCs.Cp780LibCS
 Public Class Form1
     Inherits System.Windows.Forms.Form
 

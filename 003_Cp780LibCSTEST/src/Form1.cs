@@ -2,7 +2,7 @@ using System;
 using System.Drawing;
 using System.Windows.Forms;
 using System.Runtime.InteropServices;
-using CalibCs.Cp780LibCS;
+using static CalibCs.Cp780LibCS;
 namespace Cp780LibCS_TEST
 {
 	/// <summary>
@@ -173,7 +173,7 @@ namespace Cp780LibCS_TEST
             {
                 // The dialog fills iHandle and pdev, which the rest of the job then uses, so it
                 // must run before CpCreateDC.
-                CalibCs.Cp780LibCS.Api.CpPrintDlg((void*)System.IntPtr.Zero, ref iHandle, pdev, szDriver, szDeviceName);
+                CalibCs.Cp780LibCS.Api.CpPrintDlg((int)System.IntPtr.Zero, ref iHandle, pdev, szDriver, szDeviceName);
             }
 
 			//  The length is specified in the .1mm unit.
