@@ -7,6 +7,10 @@
 #include <string.h>
 #include "cpout.h"
 
+/* The one printer known: the built-in one, by the names the programs open it by. */
+#define BUILTIN_PRINTER "BuiltIn"
+#define BUILTIN_PORT "IT3000 BuiltIn"
+
 #define CP_ERROR (-1)
 #define CPDM_OUT_BUFFER 0x0002
 #define CPDM_IN_BUFFER 0x0008
@@ -70,7 +74,7 @@ int32_t CpOpenPrinter(const char *lpszPrinter, const char *lpszPort, int32_t *lp
 {
     int i;
 
-    if (!lpszPrinter || !lpszPort || strcmp(lpszPrinter, "BuiltIn") || strcmp(lpszPort, "IT3000 BuiltIn"))
+    if (!lpszPrinter || !lpszPort || strcmp(lpszPrinter, BUILTIN_PRINTER) || strcmp(lpszPort, BUILTIN_PORT))
         return 0;
     for (i = 0; i < MAX_PRINTER; i++) {
         if (!printer_open[i]) {
@@ -307,7 +311,7 @@ int32_t CpExtEscape(int32_t hPrinter, int32_t hdc, int32_t nEscape, int32_t cbIn
 int32_t CpPrintDlg(int32_t hwnd, int32_t *lphPrinter, uint8_t *lpdmOutput,
                    const char *lpszPrinter, const char *lpszPort)
 {
-    if (!CpOpenPrinter("BuiltIn", "IT3000 BuiltIn", lphPrinter))
+    if (!CpOpenPrinter(BUILTIN_PRINTER, BUILTIN_PORT, lphPrinter))
         return 0;
     memcpy(lpdmOutput, settings, sizeof settings);
     return 1;
