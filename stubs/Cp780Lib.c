@@ -179,22 +179,19 @@ int32_t CpGetDeviceCaps(int32_t hPrinter, int32_t hdc, int32_t nIndex)
     }
 }
 
-/* lpdi: cbSize (4 bytes), DocName (33 UTF-16 units), Output (33 UTF-16 units). */
-int32_t CpStartDoc(int32_t hPrinter, int32_t hdc, const uint8_t *lpdi)
+/* Writes up to count UTF-16LE units from units, ending at a 0 unit, into out
+ * as a UTF-8 string; out holds 4 bytes a unit, plus 1. */
+static void to_utf8(const uint8_t *units, int count, char *out)
 {
-    struct dc *dc = find_dc(hPrinter, hdc);
-    char name[33 * 4];
     int i, n = 0;
 
-    if (!dc || dc->doc)
-        return CP_ERROR;
-    for (i = 0; i < 33; i++) {
-        uint32_t c = lpdi[4 + 2 * i] | lpdi[5 + 2 * i] << 8;
+    for (i = 0; i < count; i++) {
+        uint32_t c = units[2 * i] | units[2 * i + 1] << 8;
 
         if (!c)
             break;
-        if (c >= 0xD800 && c < 0xDC00 && i + 1 < 33) {
-            uint32_t low = lpdi[6 + 2 * i] | lpdi[7 + 2 * i] << 8;
+        if (c >= 0xD800 && c < 0xDC00 && i + 1 < count) {
+            uint32_t low = units[2 * i + 2] | units[2 * i + 3] << 8;
 
             if (low >= 0xDC00 && low < 0xE000) {
                 c = 0x10000 + ((c - 0xD800) << 10) + (low - 0xDC00);
@@ -202,22 +199,33 @@ int32_t CpStartDoc(int32_t hPrinter, int32_t hdc, const uint8_t *lpdi)
             }
         }
         if (c < 0x80) {
-            name[n++] = (char)c;
+            out[n++] = (char)c;
         } else if (c < 0x800) {
-            name[n++] = (char)(0xC0 | c >> 6);
-            name[n++] = (char)(0x80 | (c & 0x3F));
+            out[n++] = (char)(0xC0 | c >> 6);
+            out[n++] = (char)(0x80 | (c & 0x3F));
         } else if (c < 0x10000) {
-            name[n++] = (char)(0xE0 | c >> 12);
-            name[n++] = (char)(0x80 | (c >> 6 & 0x3F));
-            name[n++] = (char)(0x80 | (c & 0x3F));
+            out[n++] = (char)(0xE0 | c >> 12);
+            out[n++] = (char)(0x80 | (c >> 6 & 0x3F));
+            out[n++] = (char)(0x80 | (c & 0x3F));
         } else {
-            name[n++] = (char)(0xF0 | c >> 18);
-            name[n++] = (char)(0x80 | (c >> 12 & 0x3F));
-            name[n++] = (char)(0x80 | (c >> 6 & 0x3F));
-            name[n++] = (char)(0x80 | (c & 0x3F));
+            out[n++] = (char)(0xF0 | c >> 18);
+            out[n++] = (char)(0x80 | (c >> 12 & 0x3F));
+            out[n++] = (char)(0x80 | (c >> 6 & 0x3F));
+            out[n++] = (char)(0x80 | (c & 0x3F));
         }
     }
-    name[n] = '\0';
+    out[n] = '\0';
+}
+
+/* lpdi: cbSize (4 bytes), DocName (33 UTF-16 units), Output (33 UTF-16 units). */
+int32_t CpStartDoc(int32_t hPrinter, int32_t hdc, const uint8_t *lpdi)
+{
+    struct dc *dc = find_dc(hPrinter, hdc);
+    char name[33 * 4 + 1];
+
+    if (!dc || dc->doc)
+        return CP_ERROR;
+    to_utf8(lpdi + 4, 33, name);
     dc->doc = ++jobs;
     dc->pages = 0;
     cp_print("start document \"%s\"", name);
@@ -270,22 +278,16 @@ int32_t CpAbortDoc(int32_t hPrinter, int32_t hdc)
     return close_doc(hPrinter, hdc, "abort document");
 }
 
-/* lpszString arrives as UTF-8: cbCount counts characters, not bytes. */
-int32_t CpUnicodeOut(int32_t hPrinter, int32_t hdc, const char *lpszString, int32_t cbCount)
+/* lpszString arrives as UTF-16LE: cbCount counts its units, not bytes. */
+int32_t CpUnicodeOut(int32_t hPrinter, int32_t hdc, const uint8_t *lpszString, int32_t cbCount)
 {
     struct dc *dc = find_dc(hPrinter, hdc);
-    int32_t chars = 0;
-    int len = 0;
+    char text[4 * (cbCount > 0 ? cbCount : 0) + 1];
 
     if (!dc || !dc->page)
         return CP_ERROR;
-    while (lpszString[len] && chars < cbCount) {
-        len++;
-        while ((lpszString[len] & 0xC0) == 0x80)
-            len++;
-        chars++;
-    }
-    cp_print("text \"%.*s\"", len, lpszString);
+    to_utf8(lpszString, cbCount, text);
+    cp_print("text \"%s\"", text);
     return 1;
 }
 

@@ -392,7 +392,7 @@ namespace CalibCs
                 public extern static int CpUnicodeOut(
                     Int32 hPrinter,
                     Int32 hdc,
-                    [In, Out] string lpszString,
+                    [In, Out, MarshalAs(UnmanagedType.LPWStr)] string lpszString,
                     Int32 cbCount);
 
                 [DllImport("Cp780Lib.dll")]

@@ -122,8 +122,9 @@ Public Class Form1
 
         hWnd = GetForegroundWindow()
 
-        ' The dialog fills hPrinter, cpdev and the two 32-character name buffers.
-        Api.CpPrintDlg(CInt(hWnd), hPrinter, cpdev, pPrinterName, pPortName)
+        ' The dialog fills hPrinter, cpdev and the two 32-character name buffers; it returns 0 when
+        ' cancelled or failed, and then nothing is printed.
+        If Api.CpPrintDlg(CInt(hWnd), hPrinter, cpdev, pPrinterName, pPortName) = 0 Then Exit Sub
 
         ' Replaces whatever page length came back from the dialog.
         cpdev.dmPaperLength = 200

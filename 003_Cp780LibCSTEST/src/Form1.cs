@@ -172,8 +172,10 @@ namespace Cp780LibCS_TEST
             unsafe
             {
                 // The dialog fills iHandle and pdev, which the rest of the job then uses, so it
-                // must run before CpCreateDC.
-                CalibCs.Cp780LibCS.Api.CpPrintDlg((int)System.IntPtr.Zero, ref iHandle, pdev, szDriver, szDeviceName);
+                // must run before CpCreateDC. It returns 0 when cancelled or failed, and then
+                // nothing is printed.
+                if (CalibCs.Cp780LibCS.Api.CpPrintDlg((int)System.IntPtr.Zero, ref iHandle, pdev, szDriver, szDeviceName) == 0)
+                    return;
             }
 
 			//  The length is specified in the .1mm unit.

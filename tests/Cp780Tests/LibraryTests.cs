@@ -75,12 +75,14 @@ namespace Cp780Tests
             Assert.True(Api.CpStartDoc(hPrinter, hdc, docInfo) > 0);
             Assert.Equal(1, Api.CpStartPage(hPrinter, hdc));
             Assert.Equal(1, Api.CpUnicodeOut(hPrinter, hdc, "Total", 5));
+            Assert.Equal(1, Api.CpUnicodeOut(hPrinter, hdc, "合計 ¥500", 7));
             Assert.Equal(1, Api.CpAbortDoc(hPrinter, hdc));
             Assert.Equal(Def.CP_ERROR, Api.CpEndDoc(hPrinter, hdc));
             Api.CpDeleteDC(hPrinter, hdc);
             Api.CpClosePrinter(hPrinter);
 
-            Assert.Equal(new[] { "start document \"Receipt 7\"", "start page 1, length 300", "text \"Total\"", "abort document" },
+            Assert.Equal(new[] { "start document \"Receipt 7\"", "start page 1, length 300", "text \"Total\"", "text \"合計 ¥500\"",
+                "abort document" },
                 File.ReadAllLines(output));
         }
 
