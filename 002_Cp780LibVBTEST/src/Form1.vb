@@ -48,15 +48,15 @@ Public Class Form1
         Dim Esc(2) As Byte
         Dim Esc_Out(0) As Byte
 
-        pPrinterName = StrDup(32, " ")
-        pPortName = StrDup(32, " ")
+        pPrinterName = StrDup(Def.MAX_PRINTERNAME, " ")
+        pPortName = StrDup(Def.MAX_PORTNAME, " ")
 
         Dim cpdev As New CPDEVMODE
         Dim cpdocin As New CPDOCINFO
 
         Ret = Api.CpOpenPrinter("BuiltIn", "IT3000 BuiltIn", hPrinter)
 
-        Ret = Api.CpDocumentProperties(0, hPrinter, cpdev, System.IntPtr.Zero, 2)
+        Ret = Api.CpDocumentProperties(0, hPrinter, cpdev, System.IntPtr.Zero, Def.CPDM_OUT_BUFFER)
         ' Set before CpCreateDC so the first page is created with a length of 200.
         cpdev.dmPaperLength = 200
 
@@ -87,7 +87,7 @@ Public Class Form1
 
         Esc(0) = 27 : Esc(1) = &H45
         ' Sends only the first 2 bytes, ESC (27) then &H45, with no output bytes expected.
-        Ret = Api.CpExtEscape(hPrinter, hDc, 0, 2, Esc(0), 0, Esc_Out(0))
+        Ret = Api.CpExtEscape(hPrinter, hDc, Def.CPPASSTHROGH, 2, Esc(0), 0, Esc_Out(0))
 
         Ret = Api.CpEndPage(hPrinter, hDc)
         '-----------------------------------
@@ -114,8 +114,8 @@ Public Class Form1
         Dim Esc(2) As Byte
         Dim Esc_Out(0) As Byte
 
-        pPrinterName = StrDup(32, " ")
-        pPortName = StrDup(32, " ")
+        pPrinterName = StrDup(Def.MAX_PRINTERNAME, " ")
+        pPortName = StrDup(Def.MAX_PORTNAME, " ")
 
         Dim cpdev As New CPDEVMODE
         Dim cpdocin As New CPDOCINFO
@@ -153,7 +153,7 @@ Public Class Form1
 
         Esc(0) = 27 : Esc(1) = &H45
 
-        Ret = Api.CpExtEscape(hPrinter, hDc, 0, 2, Esc(0), 0, Esc_Out(0))
+        Ret = Api.CpExtEscape(hPrinter, hDc, Def.CPPASSTHROGH, 2, Esc(0), 0, Esc_Out(0))
 
         Ret = Api.CpEndPage(hPrinter, hDc)
         '-----------------------------------

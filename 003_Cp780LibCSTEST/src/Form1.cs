@@ -103,16 +103,16 @@ namespace Cp780LibCS_TEST
             CPDOCINFO pdoc     = new CPDOCINFO();
 			Int32 iHandle      = 0;
 			Int32 itmpHandle   = 0;
-			string szDriver    = (new string(' ', 32));
-			string szDeviceName= (new string(' ', 32));
+			string szDriver    = (new string(' ', Def.MAX_PRINTERNAME));
+			string szDeviceName= (new string(' ', Def.MAX_PORTNAME));
 			string szBuiltIn = "BuiltIn";
 			string szIT3000BuiltIn = "IT3000 BuiltIn";
             unsafe
             {
                 CalibCs.Cp780LibCS.Api.CpOpenPrinter(szBuiltIn, szIT3000BuiltIn, ref iHandle);
-                // The last argument 2 asks the driver to fill pdev with its current settings, so
+                // CPDM_OUT_BUFFER asks the driver to fill pdev with its current settings, so
                 // the paper length set below changes a populated mode rather than an empty one.
-                CalibCs.Cp780LibCS.Api.CpDocumentProperties(0, iHandle, pdev, System.IntPtr.Zero, 2);
+                CalibCs.Cp780LibCS.Api.CpDocumentProperties(0, iHandle, pdev, System.IntPtr.Zero, Def.CPDM_OUT_BUFFER);
 
                 //  The length is specified in the .1mm unit.
                 pdev.dmPaperLength = 200;
@@ -141,10 +141,10 @@ namespace Cp780LibCS_TEST
 			CalibCs.Cp780LibCS.Api.CpUnicodeOut(iHandle, itmpHandle, "UnicodeOUT", 10);	//Unicode+NULL
 			byte[] cmd = {0x1B,0x45,0x00};
 			byte[] buf = new byte[1];
-			// The first argument is 0 and the command length is 2, so only the first two bytes of
+			// The escape is CPPASSTHROGH and the command length is 2, so only the first two bytes of
 			// cmd are sent; the trailing 0x00 is not passed. No reply bytes are requested, so buf
 			// only gives the ref parameter a valid target.
-			CalibCs.Cp780LibCS.Api.CpExtEscape(iHandle, itmpHandle, 0, 2, ref cmd[0], 0, ref buf[0]);
+			CalibCs.Cp780LibCS.Api.CpExtEscape(iHandle, itmpHandle, Def.CPPASSTHROGH, 2, ref cmd[0], 0, ref buf[0]);
 			CalibCs.Cp780LibCS.Api.CpEndPage(iHandle, itmpHandle);
 			CalibCs.Cp780LibCS.Api.CpEndDoc(iHandle, itmpHandle);
 			// Teardown goes in reverse order of setup: the page, then the document, then the
@@ -166,8 +166,8 @@ namespace Cp780LibCS_TEST
             CPDOCINFO pdoc     = new CPDOCINFO();
 			Int32 iHandle      = 0;
 			Int32 itmpHandle   = 0;
-			string szDriver    = (new string(' ', 32));
-			string szDeviceName= (new string(' ', 32));
+			string szDriver    = (new string(' ', Def.MAX_PRINTERNAME));
+			string szDeviceName= (new string(' ', Def.MAX_PORTNAME));
 
             unsafe
             {
@@ -193,7 +193,7 @@ namespace Cp780LibCS_TEST
 			CalibCs.Cp780LibCS.Api.CpUnicodeOut(iHandle, itmpHandle, "UnicodeOUT", 10);	//Unicode+NULL
 			byte[] cmd = {0x1B,0x45,0x00};
 			byte[] buf = new byte[1];
-			CalibCs.Cp780LibCS.Api.CpExtEscape(iHandle, itmpHandle, 0, 2, ref cmd[0], 0, ref buf[0]);
+			CalibCs.Cp780LibCS.Api.CpExtEscape(iHandle, itmpHandle, Def.CPPASSTHROGH, 2, ref cmd[0], 0, ref buf[0]);
 			CalibCs.Cp780LibCS.Api.CpEndPage(iHandle, itmpHandle);
 			CalibCs.Cp780LibCS.Api.CpEndDoc(iHandle, itmpHandle);
 			CalibCs.Cp780LibCS.Api.CpDeleteDC(iHandle, itmpHandle);
