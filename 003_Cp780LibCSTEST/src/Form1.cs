@@ -103,13 +103,11 @@ namespace Cp780LibCS_TEST
             CPDOCINFO pdoc     = new CPDOCINFO();
 			Int32 iHandle      = 0;
 			Int32 itmpHandle   = 0;
-			string szDriver    = (new string(' ', Def.MAX_PRINTERNAME));
-			string szDeviceName= (new string(' ', Def.MAX_PORTNAME));
-			string szBuiltIn = "BuiltIn";
-			string szIT3000BuiltIn = "IT3000 BuiltIn";
+			string szPrinterName= (new string(' ', Def.MAX_PRINTERNAME));
+			string szPortName   = (new string(' ', Def.MAX_PORTNAME));
             unsafe
             {
-                CalibCs.Cp780LibCS.Api.CpOpenPrinter(szBuiltIn, szIT3000BuiltIn, ref iHandle);
+                CalibCs.Cp780LibCS.Api.CpOpenPrinter("BuiltIn", "IT3000 BuiltIn", ref iHandle);
                 // CPDM_OUT_BUFFER asks the driver to fill pdev with its current settings, so
                 // the paper length set below changes a populated mode rather than an empty one.
                 CalibCs.Cp780LibCS.Api.CpDocumentProperties(0, iHandle, pdev, System.IntPtr.Zero, Def.CPDM_OUT_BUFFER);
@@ -166,15 +164,15 @@ namespace Cp780LibCS_TEST
             CPDOCINFO pdoc     = new CPDOCINFO();
 			Int32 iHandle      = 0;
 			Int32 itmpHandle   = 0;
-			string szDriver    = (new string(' ', Def.MAX_PRINTERNAME));
-			string szDeviceName= (new string(' ', Def.MAX_PORTNAME));
+			string szPrinterName= (new string(' ', Def.MAX_PRINTERNAME));
+			string szPortName   = (new string(' ', Def.MAX_PORTNAME));
 
             unsafe
             {
                 // The dialog fills iHandle and pdev, which the rest of the job then uses, so it
                 // must run before CpCreateDC. It returns 0 when cancelled or failed, and then
                 // nothing is printed.
-                if (CalibCs.Cp780LibCS.Api.CpPrintDlg((int)System.IntPtr.Zero, ref iHandle, pdev, szDriver, szDeviceName) == 0)
+                if (CalibCs.Cp780LibCS.Api.CpPrintDlg(0, ref iHandle, pdev, szPrinterName, szPortName) == 0)
                     return;
             }
 
